@@ -1,6 +1,6 @@
 Imports System.Web.UI.WebControls
 
-Partial Class controles_doc_pop_cambiarEstado
+Partial Public Class controles_doc_pop_cambiarEstado
     Inherits samm_componentes.Componente
 
     Protected WithEvents drp_estados As Global.System.Web.UI.WebControls.DropDownList
@@ -25,6 +25,13 @@ Partial Class controles_doc_pop_cambiarEstado
     Protected WithEvents tr_remisionALQ As Global.System.Web.UI.HtmlControls.HtmlTableRow
     Protected WithEvents cbl_impresion As Global.System.Web.UI.WebControls.CheckBoxList
     Protected WithEvents lbl_error As Global.System.Web.UI.WebControls.Label
+    Protected a_int_alquiler As Integer
+    Protected a_bol_editaMoneda As Boolean
+
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Not IsPostBack Then s_cargarEstados(Val(Request.QueryString("estado")))
+    End Sub
 
     Private Sub s_cargarEstados(ByVal p_int_estado As Integer)
 
@@ -266,5 +273,33 @@ Partial Class controles_doc_pop_cambiarEstado
 
     End Sub
 
+    Private Sub s_cargar(ByVal p_dtt As DataTable)
+        For Each _reporte As DataRow In capadatos.samm_datos.gen_envioCorreo.f_dttgen_envioCorreos("", "", "", samm_web.web.f_str_empresaActual("gen_envioCorreo")).Rows
+            If p_dtt.Select("id=" & _reporte("id_estadotipodocumento")).Length > 0 Then cbl_impresion.Items.Add(New ListItem(_reporte("envioCorreo"), _reporte("id_reporte")))
+        Next
+    End Sub
+
+    ' codigosEstados: "id=codigo" de cada estado, para mostrarSeccion.
+    Private Sub s_cargarCodigosEstadosJavaScript(ByVal p_dtt As DataTable)
+        For Each _estado As DataRow In p_dtt.Rows
+            Page.ClientScript.RegisterArrayDeclaration("codigosEstados", "'" & _estado("id") & "=" & _estado("codigo") & "'")
+        Next
+    End Sub
+
+    Private Function f_dtt_filtrarXTipoDocumento(ByVal p_dtt As DataTable, ByVal p_int_tipoDocumento As Integer) As DataTable
+        Return New DataView(p_dtt, "id_tipoDocumento=" & p_int_tipoDocumento, "", DataViewRowState.CurrentRows).ToTable()
+    End Function
+
+    ' Valor de cada motivo: "estado|motivo", para CargarHijo_v2.
+    Private Sub s_cargarMotivos(ByVal p_str_estados As String)
+        For Each _motivo As DataRow In capadatos.samm_datos.doc_motivo.f_dttdoc_motivos("", "motivo", "", samm_web.web.f_str_empresaActual).Rows
+            If ("," & p_str_estados & ",").Contains("," & _motivo("id_estadoTipoDocumento") & ",") Then drp_total.Items.Add(New ListItem(_motivo("motivo"), _motivo("id_estadoTipoDocumento") & "|" & _motivo("id")))
+        Next
+    End Sub
+
+    ' Tipo 1: estados que exigen observaciones; 2: que exigen motivo.
+    Private Function f_str_ObtenerEstadoObligatorio(ByVal p_dtt As DataTable, ByVal p_int_tipo As Integer) As String
+        Return samm_logica.Miscelanea.f_str_campoToComas(New DataView(p_dtt, IIf(p_int_tipo = 1, "observacionesObligatorio", "motivoObligatorio") & "=True", "", DataViewRowState.CurrentRows).ToTable(), "id", ",")
+    End Function
 
 End Class
