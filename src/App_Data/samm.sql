@@ -31,7 +31,7 @@ insert into doc_estadotipodocumento_subtipodocumento values
     (1, 1, 'tecnico', 2, 1, 1), (1, 1, 'tecnico', 2, 4, 1),
     (1, 3, 'admin', 5, 6, 1), (1, 12, 'admin', 7, 8, 1), (1, 12, 'admin', 7, 9, 1);
 insert into doc_motivo values (1, 1, 'Solicitud del cliente', 3), (2, 1, 'Documento duplicado', 3);
--- 4: alquiler; 6: OT de recolección, padre de la reparación 5 (a la que le falta el elemento 101) y de la 7 (que los tiene todos)
+-- 4: alquiler; 6: OT padre de las reparaciones 5 (sin el elemento 101) y 7
 insert into doc_documento values (1, 1, 2, 1, 2, 1, 4), (2, 1, 2, 1, 2, 2, 0), (3, 1, 3, 3, 5, 2, 4), (4, 1, 6, 0, 0, 1, 0),
     (5, 1, 5, 12, 7, 1, 6), (6, 1, 2, 1, 1, 1, 0), (7, 1, 5, 12, 7, 1, 6);
 insert into doc_item values (1, 6, 100), (1, 6, 101), (1, 5, 100), (1, 7, 100), (1, 7, 101);

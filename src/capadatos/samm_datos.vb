@@ -8,15 +8,17 @@ Namespace capadatos.samm_datos
             Dim _fabrica = DbProviderFactories.GetFactory(_cnx.ProviderName)
             Dim _adaptador = _fabrica.CreateDataAdapter()
             _adaptador.SelectCommand = _fabrica.CreateCommand()
-            _adaptador.SelectCommand.Connection = _fabrica.CreateConnection()
-            _adaptador.SelectCommand.Connection.ConnectionString = _cnx.ConnectionString
-            _adaptador.SelectCommand.CommandText = p_str_sql
-            For i As Integer = 0 To p_obj_valores.Length - 1
-                Dim _par = _adaptador.SelectCommand.CreateParameter()
-                _par.ParameterName = "@p" & i
-                _par.Value = p_obj_valores(i)
-                _adaptador.SelectCommand.Parameters.Add(_par)
-            Next
+            With _adaptador.SelectCommand
+                .Connection = _fabrica.CreateConnection()
+                .Connection.ConnectionString = _cnx.ConnectionString
+                .CommandText = p_str_sql
+                For i As Integer = 0 To p_obj_valores.Length - 1
+                    Dim _par = .CreateParameter()
+                    _par.ParameterName = "@p" & i
+                    _par.Value = p_obj_valores(i)
+                    .Parameters.Add(_par)
+                Next
+            End With
             Dim _dtt As New DataTable
             _adaptador.Fill(_dtt)
             Return _dtt
