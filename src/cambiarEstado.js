@@ -14,10 +14,10 @@ function HabilitarCamposObligatorios(estados, idsMotivo, idsNotas, rfvMotivo, rf
 }
 
 function CargarHijo_v2(estados, motivos, total, hidden) {
-    var hijo = MM_findObj(motivos), todos = MM_findObj(total).options;
+    var e = MM_findObj(estados).value, hijo = MM_findObj(motivos), todos = MM_findObj(total).options;
     hijo.options.length = 0;
     for (var i = 0; i < todos.length; i++)
-        if (todos[i].value.split('|')[0] == MM_findObj(estados).value) hijo.add(new Option(todos[i].text, todos[i].value.split('|')[1]));
+        if (todos[i].value.split('|')[0] == e) hijo.add(new Option(todos[i].text, todos[i].value.split('|')[1]));
     MM_findObj(hidden).value = hijo.value;
 }
 
@@ -39,9 +39,9 @@ function validarNumeroDeMotivos(motivos, fila) { f_mostrar(fila, MM_findObj(moti
 
 // Marca el reporte que pares ("estado=reporte|estado=reporte") da al estado elegido y desmarca los otros.
 function s_seleccionarReporte(estados, lista, pares) {
-    var casillas = MM_findObj(lista) ? MM_findObj(lista).getElementsByTagName('input') : [];
+    var e = MM_findObj(estados).value, casillas = MM_findObj(lista) ? MM_findObj(lista).getElementsByTagName('input') : [];
     for (var i = 0; i < casillas.length; i++)
-        casillas[i].checked = ('|' + pares + '|').indexOf('|' + MM_findObj(estados).value + '=' + casillas[i].value + '|') >= 0;
+        casillas[i].checked = ('|' + pares + '|').indexOf('|' + e + '=' + casillas[i].value + '|') >= 0;
 }
 
 function s_estadoCerrada(estados, ids, error) { f_mostrar(error, f_enLista(estados, ids)); }
