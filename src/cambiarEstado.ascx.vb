@@ -28,7 +28,6 @@ Partial Public Class controles_doc_pop_cambiarEstado
     Protected a_int_alquiler As Integer
     Protected a_bol_editaMoneda As Boolean
 
-
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not IsPostBack Then s_cargarEstados(Val(Request.QueryString("estado")))
     End Sub
