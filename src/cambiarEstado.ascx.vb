@@ -67,7 +67,7 @@ Partial Public Class controles_doc_pop_cambiarEstado
         _esDocumentoALQ = _dttTrazabilidad.Rows.Count > 0
         If (_dttTrazabilidad.Rows.Count > 0) Then
             ' Only the first traceability row is used when several exist.
-            a_int_alquiler = CType(_dttTrazabilidad.Rows(0)("id_documento.alquiler"), Integer)
+            a_int_alquiler = _dttTrazabilidad.Rows(0)("id_documento.alquiler")
         End If
         _dttTrazabilidad = Nothing
 
@@ -148,13 +148,12 @@ Partial Public Class controles_doc_pop_cambiarEstado
         lbl_avisoOrden.Style.Item("display") = "none"
 
         'creando eventos
-        Dim _attr As System.Web.UI.AttributeCollection = drp_estados.Attributes
         ' The handler is appended with &= so any onchange already on the list is kept. The scripts
         ' then run in this order on every change: required-field toggling, reason loading, order
         ' check, colour, description, sections, exchange-rate row, reason count and report
         ' selection. The current state's orden is passed so the chosen state's order can be
         ' compared against it.
-        _attr.Item("onchange") &= "javascript:HabilitarCamposObligatorios('" & drp_estados.ClientID & "','" & _
+        drp_estados.Attributes.Item("onchange") &= "javascript:HabilitarCamposObligatorios('" & drp_estados.ClientID & "','" & _
                             f_str_ObtenerEstadoObligatorio(drp_estados.DataSource, 2) & "','" & _
                             f_str_ObtenerEstadoObligatorio(drp_estados.DataSource, 1) & "','" & _
                             rfv_motivoObligatorio.ClientID & "','" & rfv_notas.ClientID & "');" & _
@@ -261,11 +260,9 @@ Partial Public Class controles_doc_pop_cambiarEstado
             ' Visible stays True so the label is rendered for s_estadoCerrada to find, while
             ' display:none hides it until then.
             lbl_error.Attributes("style") = "display:none"
-            Dim _atributes As System.Web.UI.AttributeCollection
-            _atributes = drp_estados.Attributes
             ' This rebuilds onchange as the existing handler plus s_estadoCerrada, followed by
             ' return false. Any handler added to this list after this point would not run.
-            _atributes.Item("onchange") = drp_estados.Attributes("onchange") & "s_estadoCerrada('" & drp_estados.ClientID & "','" & itemsString & "', '" & lbl_error.ClientID & "');return false;"
+            drp_estados.Attributes.Item("onchange") = drp_estados.Attributes("onchange") & "s_estadoCerrada('" & drp_estados.ClientID & "','" & itemsString & "', '" & lbl_error.ClientID & "');return false;"
 
         End If
 
