@@ -19,7 +19,7 @@ Public Class PopTests
     End Function
 
     <Fact>
-    Public Sub J1_ListaLosEstadosALosQueLlevaElEstadoActualParaElRol()
+    Public Sub ListaLosEstadosALosQueLlevaElEstadoActualParaElRol()
         Dim _html = f_str_pop("id=1&rol=admin")
         Assert.Equal("=Seleccione...|1=Abierta|3=Cancelada|4=Cerrada", f_str_lista(_html, "drp_estados"))
         Assert.Matches("(?s)id=""cbl_impresion"".*value=""10"".*value=""11"".*value=""12"".*</table>", _html)
@@ -30,13 +30,13 @@ Public Class PopTests
     End Sub
 
     <Fact>
-    Public Sub J2_ConEstadoListaSoloEseEstado()
+    Public Sub ConEstadoListaSoloEseEstado()
         Assert.Equal("=Seleccione...|3=Cancelada", f_str_lista(f_str_pop("id=1&rol=admin&estado=3"), "drp_estados"))
         Assert.Equal("=Seleccione...|1=Abierta|3=Cancelada|4=Cerrada", f_str_lista(f_str_pop("id=1&rol=admin&estado="), "drp_estados"))
     End Sub
 
     <Fact>
-    Public Sub J3_TasaDeCambioSoloEnMonedaExtranjeraDeEntrada()
+    Public Sub TasaDeCambioSoloEnMonedaExtranjeraDeEntrada()
         Assert.DoesNotContain("id=""tr_trm""", f_str_pop("id=1&rol=admin"))
         Dim _html = f_str_pop("id=2&rol=admin")
         Assert.Contains("value=""4000.5"" name=""ctl_cambiarEstado$txt_trm"" id=""txt_trm""", _html)
@@ -49,7 +49,7 @@ Public Class PopTests
     End Sub
 
     <Fact>
-    Public Sub J4_ReparacionSinLosElementosDelPadreAvisaAlAfectarInventario()
+    Public Sub ReparacionSinLosElementosDelPadreAvisaAlAfectarInventario()
         Dim _html = f_str_pop("id=5&rol=admin")
         Assert.Contains("<span id=""lbl_error"" style=""display:none"">La OT no tiene todos los elementos de su padre", _html)
         Assert.EndsWith("s_estadoCerrada('drp_estados','9', 'lbl_error');return false;", f_str_onchange(_html))
